@@ -67,7 +67,7 @@ Partial Public Class Form1
         ReadServerData()
 
         Try
-            mySQLCon = New OleDbConnection("Provider=MySQLProv;Data Source=" + Me.serverName + ";User Id=" + Me.userName + ";Password=" + Me.passWord + ";")
+            mySQLCon = New OleDbConnection("Provider=MySQLProv;Data Source=" + Me.serverName + ";Initial Catalog=" + Me.databaseName + ";User Id=" + Me.userName + ";Password=" + Me.passWord + ";")
             mySQLCon.Open()
             mySQLCon.Close()
 
