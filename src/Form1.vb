@@ -146,10 +146,14 @@ Partial Public Class Form1
             mySQLCon.Open()
             mySQLDa.UpdateCommand = mySQLCmd
             mySQLDa.UpdateCommand.ExecuteNonQuery()
-            mySQLCon.Close()
 
         Catch ex As Exception
             MsgBox(ex.Message)
+
+        Finally
+            If Not mySQLCon Is Nothing Then
+                mySQLCon.Close()
+            End If
         End Try
     End Sub
 

@@ -115,6 +115,22 @@ Public Class Form1Tests
         End Try
     End Sub
 
+    <Fact>
+    Sub AFailedStatusChangeDoesNotBlockTheNextOne()
+        Dim settings = Path.Combine(Application.StartupPath, "sqldb.data")
+        File.WriteAllText(settings, File.ReadAllText(settings).Replace("StatusField=status", "StatusField=state"))
+        Try
+            WithForm(Sub(form)
+                         form.btnStart.PerformClick()
+                         form.btnPause.PerformClick()
+                     End Sub)
+            Assert.Equal(2, Messages.Count)
+            Assert.All(Messages, Sub(m) Assert.Contains("Unknown column 'state'", m))
+        Finally
+            File.Copy(Path.Combine(Here, "sqldb.data"), settings, True)
+        End Try
+    End Sub
+
     ' Loads a Form1 on a UI thread of its own, answering its InputBoxes with the database password and collecting
     ' the message boxes' texts, and runs body on it.
     Private Sub WithForm(body As Action(Of Form1))
