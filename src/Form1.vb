@@ -140,9 +140,9 @@ Partial Public Class Form1
 
         Try
             mySQLDa = New OleDbDataAdapter
-            mySQLCmd = New OleDbCommand("UPDATE [" + Me.tableName + "] SET [" + Me.fieldName + "] = @STATUS WHERE [" + Me.uniqueID + "] = @ID", mySQLCon)
-            mySQLCmd.Parameters.Add("@STATUS", SqlDbType.Int).Value = state
-            mySQLCmd.Parameters.Add("@ID", SqlDbType.VarChar).Value = Environment.MachineName
+            mySQLCmd = New OleDbCommand("UPDATE [" + Me.tableName + "] SET [" + Me.fieldName + "] = ? WHERE [" + Me.uniqueID + "] = ?", mySQLCon)
+            mySQLCmd.Parameters.Add("@STATUS", OleDbType.Integer).Value = state
+            mySQLCmd.Parameters.Add("@ID", OleDbType.VarChar).Value = Environment.MachineName
             mySQLCon.Open()
             mySQLDa.UpdateCommand = mySQLCmd
             mySQLDa.UpdateCommand.ExecuteNonQuery()

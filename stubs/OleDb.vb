@@ -45,8 +45,9 @@ Namespace Global.System.Data.OleDb
             Me.Parameters = parameters
         End Sub
 
+        ' As in OLE DB, parameters bind to the ? placeholders by their order; the name is not handed on.
         Public Function Add(ByVal parameterName As String, ByVal value As Object) As MySqlParameter
-            Return Parameters.AddWithValue(parameterName, value)
+            Return Parameters.AddWithValue("", value)
         End Function
     End Class
 
